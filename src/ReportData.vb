@@ -63,12 +63,13 @@ Public Class ReportData
         ReDim _lowerReport(-1)
     End Sub
     ''' <summary>
-    ''' Reads the DotColour text into DotColourString. Unlike the file-name constructor, this one
-    ''' does not convert that text to a colour.
+    ''' Reads the DotColour text into DotColourString and converts it to a colour, as the file-name
+    ''' constructor does.
     ''' </summary>
     Public Sub New(ByVal XMLDoc As Xml.XmlDocument)
         _xmlDoc = XMLDoc
         LoadXML()
+        _dotColour = convertHexStringrToColor(_colourString)
     End Sub
     Public Sub Clear()
         Dim i, j As Integer
@@ -304,7 +305,7 @@ Public Class ReportData
     Public Function GetCompanyLogoForXML() As String
         If _companyLogo.ToUpper.EndsWith(".BMP") Then
             Dim logoBMP As New System.Drawing.Bitmap(_companyLogo)
-            Dim logoJpgPath As String = System.IO.Path.GetDirectoryName(_companyLogo) + "\" + System.IO.Path.GetFileNameWithoutExtension(_companyLogo) + ".jpg"
+            Dim logoJpgPath As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(_companyLogo), System.IO.Path.GetFileNameWithoutExtension(_companyLogo) + ".jpg")
             If Not System.IO.File.Exists(logoJpgPath) Then
                 logoBMP.Save(logoJpgPath, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
@@ -360,7 +361,7 @@ Public Class ReportData
             Return _colourString
         End Get
         Set(ByVal value As String)
-            _colourString = value
+            _dotColour = convertHexStringrToColor(value)
             _colourString = convertColourToHexString(_dotColour)
         End Set
     End Property
