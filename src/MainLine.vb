@@ -55,6 +55,7 @@ Public Class MainLine
     Public Sub Clear()
         Dim i As Integer
 
+        _definition.Clear()
         For i = 0 To _subDefinitions.Length - 1
             _subDefinitions(i).Clear()
         Next

@@ -309,6 +309,7 @@ Public Class ReportData
             If Not System.IO.File.Exists(logoJpgPath) Then
                 logoBMP.Save(logoJpgPath, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
+            logoBMP.Dispose()
             Return logoJpgPath
         End If
 

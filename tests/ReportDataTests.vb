@@ -91,6 +91,7 @@ Public Class ReportDataTests
         report.Clear()
 
         Assert.False(report.AllValuesSet)
+        Assert.Equal("Litres=", Text(report.UpperReport(0).Data(0).Definition))
         Assert.Equal("Cows=", Text(report.UpperReport(0).Data(0).SubDefinitions(0)))
         Assert.False(report.LowerReport(0).AllValuesSet)
     End Sub
