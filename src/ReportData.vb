@@ -69,7 +69,7 @@ Public Class ReportData
     Public Sub New(ByVal XMLDoc As Xml.XmlDocument)
         _xmlDoc = XMLDoc
         LoadXML()
-        _dotColour = convertHexStringrToColor(_colourString)
+        _dotColour = convertHexStringToColor(_colourString)
     End Sub
     Public Sub Clear()
         Dim i, j As Integer
@@ -152,7 +152,7 @@ Public Class ReportData
         _xmlDoc.Load(FileName)
         LoadXML()
         ' The conversion uses the DotColour text that LoadXML has just read.
-        _dotColour = convertHexStringrToColor(_colourString)
+        _dotColour = convertHexStringToColor(_colourString)
     End Sub
     ''' <summary>
     ''' ForFlash changes only the CompanyLogo value. It writes a path the Flash viewer can use, with
@@ -264,7 +264,7 @@ Public Class ReportData
     ''' Accepts a "0x" or "#" prefix by turning it into the "&amp;H" prefix that CInt parses. For
     ''' example, "0x0AFF00" becomes "&amp;H0AFF00", which is 720640.
     ''' </summary>
-    Private Function convertHexStringrToColor(ByVal HexString As String) As Color
+    Private Function convertHexStringToColor(ByVal HexString As String) As Color
         HexString = HexString.Replace("0x", "&H")
         HexString = HexString.Replace("#", "&H")
         ' FromArgb(Integer) takes alpha from the top byte, which is 0 for six hex digits. The
@@ -362,7 +362,7 @@ Public Class ReportData
             Return _colourString
         End Get
         Set(ByVal value As String)
-            _dotColour = convertHexStringrToColor(value)
+            _dotColour = convertHexStringToColor(value)
             _colourString = convertColourToHexString(_dotColour)
         End Set
     End Property
