@@ -1,5 +1,5 @@
 ''' <summary>
-''' One test a job of ../shared/JOBS.md, then the rules the jobs rest on.
+''' One test for each use a caller makes of the library, then the rules those uses rest on.
 ''' </summary>
 Public Class ReportDataTests
 
